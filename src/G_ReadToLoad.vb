@@ -25,6 +25,7 @@ Module G_ReadToLoad
         Dim CTemp1 As Byte
         DGVColIndex = A.DGV.Columns.Count
         Forminit = True '页面加载到数据标志
+        A.ComboBox14.Items.Clear()
         With A
 
             For i = 0 To A.DGV.Rows.Count - 1
