@@ -11,10 +11,13 @@ dotnet build -nologo -v q $PROJECT
 dotnet build -nologo -v q stubs/Radio/Radio.vbproj
 gcc -shared -fPIC -o /tmp/analog1-shim.so stubs/serialshim.c -ldl
 trap 'kill $(jobs -p) 2>/dev/null' EXIT
-rm -f /tmp/analog1-pc /tmp/analog1-radio /tmp/analog1-test-pc /tmp/analog1-test-radio
-socat pty,raw,echo=0,link=/tmp/analog1-pc pty,raw,echo=0,link=/tmp/analog1-radio &
-socat pty,raw,echo=0,link=/tmp/analog1-test-pc pty,raw,echo=0,link=/tmp/analog1-test-radio &
-while [ ! -e /tmp/analog1-radio ] || [ ! -e /tmp/analog1-test-radio ]; do sleep 0.1; done
+# The pair the tests answer on themselves is started for the tests alone.
+PAIRS=analog1; [ "$1" = test ] && PAIRS="analog1 analog1-test"
+for P in $PAIRS; do
+  rm -f /tmp/$P-pc /tmp/$P-radio
+  socat pty,raw,echo=0,link=/tmp/$P-pc pty,raw,echo=0,link=/tmp/$P-radio &
+  while [ ! -e /tmp/$P-radio ]; do sleep 0.1; done
+done
 mono stubs/Radio/bin/Debug/net48/Radio.exe /tmp/analog1-radio $MEMORY &
 if [ "$1" = test ]; then
   xvfb-run -a env LD_PRELOAD=/tmp/analog1-shim.so mono \

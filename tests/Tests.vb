@@ -171,7 +171,6 @@ Public Class Tests
                                Frames += 1
                                Return {If(Frames = 1, &H86, &H15)}
                            End Function)
-        COMopen(True)
         Assert.IsFalse(WriteData(5, &H82))
         Radio.Close()
         Assert.AreEqual(2, Frames)
