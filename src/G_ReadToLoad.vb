@@ -171,7 +171,7 @@ Module G_ReadToLoad
             End Try
             Dim TTA As Byte
             ' Byte 10 of row &H7D holds a 0-based channel number; a value above 15 is replaced by
-            ' &HFF, and the first listed channel is selected.
+            ' &HFF, and the first listed channel, if any, is selected.
             TTA = ReadData(&H7D, 10)
             If TTA > 15 Then GoTo TTAT
             For i = 0 To .ComboBox14.Items.Count - 1
@@ -185,7 +185,7 @@ Module G_ReadToLoad
             GoTo TTAC
 TTAT:
             ReadData(&H7D, 10) = &HFF
-            .ComboBox14.SelectedIndex = 0
+            If .ComboBox14.Items.Count > 0 Then .ComboBox14.SelectedIndex = 0
 TTAC:
 
         End With

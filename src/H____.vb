@@ -19,8 +19,8 @@ Module H_读写频
         End If
         TnowRW = My.Computer.Clock.TickCount
         connectOK = Connect1()
-        ' A failed handshake jumps to SendFail with sendStartB still False, so the failure message
-        ' appears and the button is re-enabled.
+        ' A failed handshake jumps to SendFail with sendStartB still False, so the port is closed,
+        ' the failure message appears and the button is re-enabled.
         If connectOK = False Then
 
             GoTo SendFail
@@ -36,7 +36,7 @@ Module H_读写频
         ' mismatch the session ends before any channel data moves.
         Select Case PassWordFlag
             Case False
-                MsgBox(LangStr(1422), MsgBoxStyle.YesNo Or MsgBoxStyle.AbortRetryIgnore)
+                MsgBox(LangStr(1422), MsgBoxStyle.OkOnly)
                 AFRW.Close()
                 A.SerialPort1.Close()
                 AFRW.Button1.Enabled = True
@@ -98,6 +98,8 @@ Module H_读写频
 
         Catch ex As Exception
             FormMsgBox(ProgName, &H2, LangStr(1220), 300, 160)
+            A.SerialPort1.Close()
+            AFRW.Button1.Enabled = True
             Exit Sub
         End Try
         '如果不能连接则退出，
@@ -105,6 +107,7 @@ SendFail:
         ' Completed transfers also fall through to this label; sendStartB is then True, so nothing
         ' more happens here.
         If sendStartB = False Then
+            A.SerialPort1.Close()
             FormMsgBox(ProgName, &H2, LangStr(1417), 300, 160)
             AFRW.Button1.Enabled = True
             AFRW.Button1.Focus()

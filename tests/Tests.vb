@@ -52,6 +52,16 @@ Public Class Tests
         Assert.IsTrue(F.CheckBox4.Checked)
         Transfer(True)
         Assert.AreEqual(3, F.ComboBox14.Items.Count)
+        ' No channel in use and a stored channel above 15: the load still ends.
+        Dim Lines() As String = IO.File.ReadAllLines(Memory)
+        For i = 2 To 33
+            Lines(i) = "FF FF FF FF FF FF FF FF"
+        Next
+        Lines(120) = "47 03 00 05 02 00 10 04"
+        IO.File.WriteAllLines(Memory, Lines)
+        Transfer(True)
+        Assert.AreEqual(0, F.ComboBox14.Items.Count)
+        Assert.IsFalse(Forminit)
     End Sub
 
     <Test> Public Sub WriteStoresTheTableAndTheNewPassword()
@@ -180,5 +190,8 @@ Public Class Tests
         F.SerialPort1.PortName = "/tmp/analog1-test-pc"
         COMopen(True)
         Assert.IsFalse(Connect1())
+        Setting_Resave()
+        Transfer(True)
+        Assert.IsFalse(F.SerialPort1.IsOpen)
     End Sub
 End Class
