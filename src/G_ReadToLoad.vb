@@ -14,16 +14,12 @@ Module G_ReadToLoad
         Dim CHI As Integer
         Dim CLO As Integer
         Dim i As Integer
-        Dim DGVColIndex As Integer
 
         Dim ReadDGVHZ As String
         Dim ReadDGVMX As String
         '-------------------------------
-        Dim nChi As Integer '偶数地址
-        Dim nClo As Integer '奇数地址
         Dim CTemp As Byte
         Dim CTemp1 As Byte
-        DGVColIndex = A.DGV.Columns.Count
         Forminit = True '页面加载到数据标志
         A.ComboBox14.Items.Clear()
         With A
@@ -33,8 +29,6 @@ Module G_ReadToLoad
                 ' 10, and so on; CHI holds the frequencies, CLO the tones and flags.
                 CHI = 2 * i + 7
                 CLO = CHI + 1
-                nChi = 2 * (i + 1) + 5
-                nClo = nChi + 1
                 ' Bytes 4–7 of row CHI give grid column 1 and bytes 8–11 give column 3.
                 ReadDGVHZ = FreqSS(CHI, &H4)
                 ReadDGVMX = FreqSS(CHI, &H8)
@@ -55,7 +49,7 @@ Module G_ReadToLoad
                         Dim Freq_hz As Single
                         ' The hex text is read as decimal digits: text "14455000" gives Val
                         ' 14455000, and dividing by 100000 gives 144.55.
-                        Freq_hz = CSng(Val(ReadDGVHZ) / 100000)
+                        Freq_hz = Val(ReadDGVHZ) / 100000
 
                         If RXFQMin <= Freq_hz And Freq_hz <= RXFQMax Then
                         Else

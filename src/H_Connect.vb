@@ -3,7 +3,6 @@
 Module H_Connect
     Public Function Connect1() As Boolean
         PassWordFlag = True
-        Dim Delaym As Long = 15
         If RwLatency > 400 Then
             RwLatency = 20
         End If

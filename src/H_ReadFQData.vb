@@ -3,8 +3,6 @@
 ' returns False, and ReadData is left untouched.
 Module H_ReadFQData
     Public Function ReadFQData(ByVal A As Integer, ByVal B As Integer) As Boolean
-        Dim bArArray(3) As Byte
-        Dim T2(0) As Byte
         If SCsend1(TX6, &H1, RwLatency, RWCycles, &H1, "06") = False Then
             Runss = "命令失败 " & RRss
             Return False

@@ -4,7 +4,6 @@
 ' text.
 Module H_SendStart
     Public Function SendStart1() As Boolean
-        Dim Delaym As Long = 15
         Try
             If SCsend1(TX2, &H1, RwLatency, RWCycles, 8, "53") = False Then
                 Runss = "02 返回失败" & RRss & " ,[" & TT1 & "]"
