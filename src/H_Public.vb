@@ -13,7 +13,7 @@ Module H_Public
     Public TX52() As Byte = {&H52, 0, 0, &H8}
     Public TX62() As Byte = {&H62}
     Public RR() As Byte
-    Public RRss, Runss, passwork, ProgName As String
+    Public RRss, Runss, RadioPassword, ProgName As String
     Public Runcode, PassWordFlag, LangFlag, Forminit As Boolean
     Public MIMACLEAR As Boolean = True
     Public TT1, TnowRW, MsgKey, Com1Max As Integer
@@ -50,7 +50,7 @@ Module H_Public
                 Loop
             End With
             For i = 0 To got - 1
-                RRss &= HEXss(RR(i))
+                RRss &= NUMtoHEX(RR(i))
             Next
             Runcode = got = replyLen And RRss.StartsWith(expect)
         Catch ex As Exception
@@ -60,10 +60,6 @@ Module H_Public
 
     Public Function NUMtoHEX(ByVal b As Byte) As String
         Return b.ToString("X2")
-    End Function
-
-    Public Function HEXss(ByVal b As Byte) As String
-        Return NUMtoHEX(b)
     End Function
 
     ''' <summary>A password byte as its digit; any other value (&HFF, no digit) as a space.</summary>

@@ -1,6 +1,6 @@
 ' Performs the three exchanges that follow the handshake and checks the password. Only when all
 ' three replies arrive does it turn the third reply's bytes into text with MCodeREAD and store
-' that text in passwork. It then sets PassWordFlag by whether TextBox1 equals SuperKey or that
+' that text in RadioPassword. It then sets PassWordFlag by whether TextBox1 equals SuperKey or that
 ' text.
 Module H_SendStart
     Public Function SendStart1() As Boolean
@@ -19,7 +19,7 @@ Module H_SendStart
                         For i = 0 To UBound(RR)
                             Mimas = Replace(Mimas & MCodeREAD(RR(i)), " ", "")
                         Next
-                        passwork = Mimas
+                        RadioPassword = Mimas
                         Mimas1 = A.TextBox1.Text
 
                         Select Case Mimas1

@@ -92,7 +92,7 @@ Public Class Tests
         F.TextBox1.Text = "1234"
         Transfer(True)
         Assert.IsTrue(PassWordFlag)
-        Assert.AreEqual("1234", passwork)
+        Assert.AreEqual("1234", RadioPassword)
     End Sub
 
     <Test> Public Sub PortThatCannotOpenAndTheSavedPort()
